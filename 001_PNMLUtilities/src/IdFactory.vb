@@ -1,0 +1,28 @@
+''' <summary>
+''' Ids start at 1, and 0 is never handed out.
+''' </summary>
+Public Class IdFactory
+
+  ''' <summary>
+  ''' Returns 2.0 for 2.5 and 4.0 for 3.5, so the shape stays whole.
+  ''' </summary>
+  Public Sub New()
+    MyBase.New()
+  End Sub
+
+  Public Event WrapAround()
+
+  Public ReadOnly Property NextId() As Long
+    Get
+      If _id = Long.MaxValue Then
+        _id = 0
+        RaiseEvent WrapAround()
+      End If
+      _id += 1
+      Return _id
+    End Get
+  End Property
+
+  Private _id As Integer = 0
+
+End Class

@@ -1,0 +1,22 @@
+Public Class Xslt2AnyFilter
+    Implements IXM2TextFilter
+
+    Private _xsltProc As New System.Xml.Xsl.XslCompiledTransform
+
+    Public Sub New(ByVal xsltUrl As String)
+        ' The style sheet is compiled once here and reused for every Xml2Any call.
+        _xsltProc.Load(Installation.FullPathToFile(xsltUrl))
+    End Sub
+
+    Public Function Xml2Any(ByVal rdr As System.Xml.XmlReader) As System.IO.BinaryReader Implements IXM2TextFilter.Xml2Any
+        Dim reader As System.Xml.XPath.XPathDocument = New System.Xml.XPath.XPathDocument(rdr),
+        iNav As System.Xml.XPath.IXPathNavigable = reader.CreateNavigator(),
+        memStrm As System.IO.MemoryStream = New System.IO.MemoryStream
+        _xsltProc.Transform(iNav,
+                            System.Xml.XmlWriter.Create(memStrm, _xsltProc.OutputSettings))
+        ' Rewinds so the returned reader starts at the first output byte.
+        memStrm.Position = 0
+        Return New System.IO.BinaryReader(memStrm)
+
+    End Function
+End Class
