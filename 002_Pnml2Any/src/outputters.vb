@@ -65,8 +65,9 @@ Public MustInherit Class PnmlConverter
             Console.Error.WriteLine("Fatal: problems reading the input: " + e.Message)
             Exit Sub
         End Try
-        ' Nothing skips editing. A failing edit only warns, and the document is still exported.
-        If Not operation Is Nothing Then
+        ' Nothing or an empty name skips editing. A failing edit only warns, and the document is
+        ' still exported.
+        If operation <> "" Then
             Try
                 editOperations.Apply(operation, doc.ContentAsSelection)
             Catch e As Exception
@@ -180,7 +181,7 @@ Public Class Pnml2PnmlConverter
         End Get
     End Property
     Protected Overrides Sub ToStdout(ByVal doc As PNMLDocument)
-        Dim writer As New XmlTextWriter(Console.OpenStandardOutput, Text.Encoding.UTF8)
+        Dim writer As New XmlTextWriter(Console.OpenStandardOutput, Encoding.UTF8)
         ' Formate output for a human interface
         writer.Formatting = Formatting.Indented
         PNMLIO.PNMLIO.Export(doc, writer, Nothing)
