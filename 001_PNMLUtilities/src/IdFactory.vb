@@ -23,6 +23,6 @@ Public Class IdFactory
     End Get
   End Property
 
-  Private _id As Integer = 0
+  Private _id As Long = 0
 
 End Class
