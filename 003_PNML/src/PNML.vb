@@ -211,7 +211,7 @@ Namespace PNML
     ''' <summary>
     ''' Every node, arc and page.
     ''' </summary>
-    Public ReadOnly Objects As New List(Of PNMLObject)
+    Friend ReadOnly Objects As New List(Of PNMLObject)
 
     ''' <summary>
     ''' What stands directly in each net: its nodes, arcs and pages.
@@ -225,7 +225,7 @@ Namespace PNML
     ''' <summary>
     ''' The object of that id, or Nothing.
     ''' </summary>
-    Public Function Node(ByVal id As String) As PNMLObject
+    Friend Function Node(ByVal id As String) As PNMLObject
       Dim res As PNMLObject = Nothing
       _byId.TryGetValue(id, res)
       Return res
@@ -234,7 +234,7 @@ Namespace PNML
     ''' <summary>
     ''' Follows a reference node to the node it finally refers to; any other object is itself.
     ''' </summary>
-    Public Shared Function Deref(ByVal obj As PNMLObject) As PNMLObject
+    Friend Shared Function Deref(ByVal obj As PNMLObject) As PNMLObject
       Do While TypeOf obj Is PNMLReference
         obj = obj.Document.Node(obj.Xml.GetAttribute("ref"))
       Loop

@@ -64,7 +64,8 @@ Namespace PNMLImaging
       g.SmoothingMode = SmoothingMode.AntiAlias
       g.ScaleTransform(zoom, zoom)
       g.TranslateTransform(-area.X, -area.Y)
-      Using font As New Font(FontFamily.GenericSansSerif, 9), pen As New Pen(Color.Black), arrow As New Pen(Color.Black)
+      Using font As New Font(FontFamily.GenericSansSerif, 9), pen As New Pen(Color.Black), arrow As New Pen(Color.Black),
+            centred As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
         arrow.CustomEndCap = New AdjustableArrowCap(4, 4)
         For Each arc As PNMLArc In doc.Objects.OfType(Of PNMLArc)()
           If arc.Source Is Nothing OrElse arc.Target Is Nothing Then Continue For
@@ -76,7 +77,6 @@ Namespace PNMLImaging
           g.DrawLine(arrow, a.X + dx, a.Y + dy, b.X - dx, b.Y - dy)
           If arc.Weight > 1 Then g.DrawString(arc.Weight.ToString, font, Brushes.Black, (a.X + b.X) / 2, (a.Y + b.Y) / 2)
         Next
-        Dim centred As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
         For Each node As PNMLObject In nodes(doc)
           Dim p As PointF = node.Position
           Dim box As New RectangleF(p.X - radius, p.Y - radius, 2 * radius, 2 * radius)
