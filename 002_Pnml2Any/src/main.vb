@@ -70,6 +70,8 @@ Public Module Main
                 ' The converter parses Console.In, so the redirection above decides which file it
                 ' reads.
                 convert.ConvertedStdinToStdout(operation)
+                ' Closes this file's reader before the next file is opened.
+                System.Console.In.Close()
             Next
         Catch e As Exception
             ' Any exception that reaches here ends the whole run, so files after the failing one

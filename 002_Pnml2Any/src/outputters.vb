@@ -97,6 +97,7 @@ Friend Class Pnml2BitmapConverter
         ' The lookup takes the extension with its dot, e.g. "png" becomes ".png".
         BM.Save(it, PNMLImaging.Utilities.ImageFormat("." + _extension))
         it.Close()
+        BM.Dispose()
     End Sub
     Public Overrides ReadOnly Property MimeType() As String
         Get
@@ -285,7 +286,8 @@ Public Class Pnml2PimConverter
             Next
             pw.WriteLine()
         Next
-        pw.Close()
+        ' Flushed, not closed: Console.Out is shared by every file of the run.
+        pw.Flush()
     End Sub
 
 End Class

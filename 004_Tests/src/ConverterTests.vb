@@ -85,6 +85,19 @@ Public Class ConverterTests
     Assert.EndsWith("# initial marking:" & vbLf & "2 0 " & vbLf & vbLf &
                     "# inputs, one line per transition:" & vbLf & "2 0 " & vbLf & "0 1 " & vbLf & vbLf &
                     "# outputs, one line per transition:" & vbLf & "0 1 " & vbLf & "1 0 " & vbLf, pim)
+    ' Main hands every file to the same converter and Console.Out, so the second file prints too.
+    Dim out As New StringWriter, savedOut As TextWriter = Console.Out, savedIn As TextReader = Console.In
+    Console.SetOut(out)
+    Try
+      For Each input As String In {Net.ToString, Net.ToString}
+        Console.SetIn(New StringReader(input))
+        Pnml2Any.PnmlConverter.Outputting("pim").ConvertedStdinToStdout()
+      Next
+    Finally
+      Console.SetOut(savedOut)
+      Console.SetIn(savedIn)
+    End Try
+    Assert.Equal(pim & pim, out.ToString.Replace(vbCrLf, vbLf))
   End Sub
 
   <Fact>
