@@ -14,7 +14,8 @@ Namespace PNMLImaging
 
     Public Shared Function BitmapWithNet(ByVal doc As PNMLDocument, ByVal transparent As Boolean, ByVal zoom As Single) As Bitmap
       Dim area As RectangleF = netArea(doc)
-      Dim res As New Bitmap(CInt(Math.Ceiling(area.Width * zoom)), CInt(Math.Ceiling(area.Height * zoom)))
+      Dim size As Size = pixelSize(area, zoom)
+      Dim res As New Bitmap(size.Width, size.Height)
       Using g As Graphics = Graphics.FromImage(res)
         draw(g, doc, area, transparent, zoom)
       End Using
@@ -26,7 +27,7 @@ Namespace PNMLImaging
     ''' </summary>
     Public Shared Function MetaFileWithNet(ByVal doc As PNMLDocument, ByVal transparent As Boolean, ByVal zoom As Single) As Metafile
       Dim area As RectangleF = netArea(doc)
-      Dim frame As New RectangleF(0, 0, CInt(Math.Ceiling(area.Width * zoom)), CInt(Math.Ceiling(area.Height * zoom)))
+      Dim frame As New RectangleF(PointF.Empty, pixelSize(area, zoom))
       Dim res As Metafile
       Using reference As New Bitmap(1, 1), referenceGraphics As Graphics = Graphics.FromImage(reference)
         Dim hdc As IntPtr = referenceGraphics.GetHdc
@@ -57,6 +58,13 @@ Namespace PNMLImaging
       Dim xs = nodes(doc).Select(Function(n) n.Position.X).DefaultIfEmpty(0)
       Dim ys = nodes(doc).Select(Function(n) n.Position.Y).DefaultIfEmpty(0)
       Return RectangleF.FromLTRB(xs.Min - margin, ys.Min - margin, xs.Max + margin, ys.Max + margin)
+    End Function
+
+    ''' <summary>
+    ''' The area scaled by the zoom, in whole pixels: the size of both the bitmap and the metafile.
+    ''' </summary>
+    Private Shared Function pixelSize(ByVal area As RectangleF, ByVal zoom As Single) As Size
+      Return New Size(CInt(Math.Ceiling(area.Width * zoom)), CInt(Math.Ceiling(area.Height * zoom)))
     End Function
 
     Private Shared Sub draw(ByVal g As Graphics, ByVal doc As PNMLDocument, ByVal area As RectangleF, ByVal transparent As Boolean, ByVal zoom As Single)
