@@ -1,5 +1,5 @@
 Public Class Xslt2AnyFilter
-    Implements IXM2TextFilter
+    Implements IXML2TextFilter
 
     Private _xsltProc As New System.Xml.Xsl.XslCompiledTransform
 
@@ -8,11 +8,9 @@ Public Class Xslt2AnyFilter
         _xsltProc.Load(Installation.FullPathToFile(xsltUrl))
     End Sub
 
-    Public Function Xml2Any(ByVal rdr As System.Xml.XmlReader) As System.IO.BinaryReader Implements IXM2TextFilter.Xml2Any
-        Dim reader As System.Xml.XPath.XPathDocument = New System.Xml.XPath.XPathDocument(rdr),
-        iNav As System.Xml.XPath.IXPathNavigable = reader.CreateNavigator(),
-        memStrm As System.IO.MemoryStream = New System.IO.MemoryStream
-        _xsltProc.Transform(iNav,
+    Public Function Xml2Any(ByVal rdr As System.Xml.XmlReader) As System.IO.BinaryReader Implements IXML2TextFilter.Xml2Any
+        Dim memStrm As System.IO.MemoryStream = New System.IO.MemoryStream
+        _xsltProc.Transform(New System.Xml.XPath.XPathDocument(rdr),
                             System.Xml.XmlWriter.Create(memStrm, _xsltProc.OutputSettings))
         ' Rewinds so the returned reader starts at the first output byte.
         memStrm.Position = 0

@@ -1,4 +1,4 @@
-Public Interface IXM2TextFilter
+Public Interface IXML2TextFilter
     ''' <summary>
     ''' Returns bytes, so the output need not be XML.
     ''' </summary>
