@@ -3,9 +3,6 @@
 ''' </summary>
 Public Class IdFactory
 
-  ''' <summary>
-  ''' Returns 2.0 for 2.5 and 4.0 for 3.5, so the shape stays whole.
-  ''' </summary>
   Public Sub New()
     MyBase.New()
   End Sub

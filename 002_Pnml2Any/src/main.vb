@@ -1,10 +1,7 @@
 Imports System.IO
-Imports PnmlUtilities
+Imports PNMLUtilities
 Imports PNML
 
-''' <summary>
-''' The namespace to convert PNML to any other format IO
-''' </summary>
 ''' <summary>
 ''' This class declares the main of the Pnml2Any converter called from Tpn
 ''' </summary>
