@@ -93,10 +93,10 @@ Friend Class Pnml2BitmapConverter
     End Sub
     Protected Overrides Sub ToStdout(ByVal doc As PNML.PNMLDocument)
         Dim BM As Bitmap = Imager.BitmapWithNet(doc, False, 1.0F)
-        Dim it = Console.OpenStandardOutput ' Open the stout stream
+        Dim stdout = Console.OpenStandardOutput
         ' The lookup takes the extension with its dot, e.g. "png" becomes ".png".
-        BM.Save(it, PNMLImaging.Utilities.ImageFormat("." + _extension))
-        it.Close()
+        BM.Save(stdout, PNMLImaging.Utilities.ImageFormat("." + _extension))
+        stdout.Close()
         BM.Dispose()
     End Sub
     Public Overrides ReadOnly Property MimeType() As String
@@ -124,7 +124,7 @@ Friend Class Pnml2MetafileConverter
         _emfType = emfType
     End Sub
     Protected Overrides Sub ToStdout(ByVal doc As PNML.PNMLDocument)
-        Dim it = Console.OpenStandardOutput ' Open the stout stream
+        Dim stdout = Console.OpenStandardOutput
         Dim MetaBM As Imaging.Metafile = Imager.MetaFileWithNet(doc, False, 1.0F)
         Dim MS As New IO.MemoryStream
         Dim MetaFileGraphics As Graphics = Nothing
@@ -157,8 +157,8 @@ Friend Class Pnml2MetafileConverter
             MetaFileGraphics.Dispose()
         End Try
         MS.Position = 0
-        MS.WriteTo(it)
-        it.Close()
+        MS.WriteTo(stdout)
+        stdout.Close()
     End Sub
     Public Overrides ReadOnly Property MimeType() As String
         Get
@@ -207,12 +207,12 @@ Public Class Pnml2Cpn6Converter
     Protected Overrides Sub ToStdout(ByVal doc As PNMLDocument)
         ' The stylesheet filter reads from an XmlReader, so the document is exported to a string
         ' first.
-        Dim mystream As StringBuilder = New StringBuilder ' memory stream
-        PNMLIO.PNMLIO.Export(doc, New XmlTextWriter(New StringWriter(mystream)), Nothing)
+        Dim pnmlText As New StringBuilder
+        PNMLIO.PNMLIO.Export(doc, New XmlTextWriter(New StringWriter(pnmlText)), Nothing)
         ' Static, so the stylesheet filter is built on the first call and reused for later
         ' documents.
         Static tr As New PNMLUtilities.Xslt2AnyFilter("Cpn\pnml2cpn.xslt")
-        Dim response As BinaryReader = tr.Xml2Any(New XmlTextReader(New StringReader(mystream.ToString)))
+        Dim response As BinaryReader = tr.Xml2Any(New XmlTextReader(New StringReader(pnmlText.ToString)))
         Dim w As New BinaryWriter(Console.OpenStandardOutput)
         While (True)
             ' Copies in 2048-byte chunks. ReadBytes returns an empty array only at the end of the
